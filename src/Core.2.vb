@@ -470,6 +470,14 @@ Public Class AntennaMaster
     <DataMember(Order:=38)>
     Public Reader3Ant4Sens As Integer
 
+    Public Sub New()
+        MyBase.New()
+    End Sub
+
+    Public Sub New(ByVal ErrCode As ErrorCode, ByVal ErrMsg As String)
+        MyBase.New(ErrCode, ErrMsg)
+    End Sub
+
 End Class
 
 #End Region

@@ -124,6 +124,19 @@ Public Class CoreClientControl
     End Function
 
     ''' <summary>
+    ''' The key-changed event starts signalled, so the first pass of ThreadMain builds the proxy.
+    ''' Until the first authentication the response carries NoResponse.
+    ''' </summary>
+    Public Sub New(EndPointName As String, SerialNumber As String)
+        InitMembers(EndPointName, SerialNumber)
+        mManualEvent_ConnectionKeyChanged = New ManualResetEvent(True)
+        mManualEvent_StationStatusChanged = New ManualResetEvent(False)
+        mManualWaitEvent_DataAvailable = New ManualResetEvent(False)
+        mStationStatus = New StationStatus()
+        mCoreAuthRspnse = New CoreAuthResponse(ErrorCode.NoResponse, "Not Authenticated")
+    End Sub
+
+    ''' <summary>
     ''' Set the serial number and initialize data structures
     ''' </summary>
     ''' <param name="EndPointName"></param>

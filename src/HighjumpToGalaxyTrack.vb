@@ -9,7 +9,7 @@ Imports RenleTro.RFID
 ''' element sequence, so new members should take higher numbers.
 ''' </summary>
 <Serializable()> _
-   <Diagnostics.DebuggerDisplay("{ToString(),nq}")> _
+   <System.Diagnostics.DebuggerDisplay("{ToString(),nq}")> _
    <System.Runtime.Serialization.DataContract()> _
 <CLSCompliant(False)> _
 Public Class HighjumpToGalaxyTrack  ''''''CLASS**********************************
@@ -79,7 +79,7 @@ End Class
 <Serializable()> _
 <System.Runtime.Serialization.DataContract()> _
 <CLSCompliant(False)> _
-<Diagnostics.DebuggerDisplay("{ToString(),nq}")> _
+<System.Diagnostics.DebuggerDisplay("{ToString(),nq}")> _
 Public Class HighjumpToGalaxyTrackResponse
     Inherits CoreMessage
 
@@ -141,7 +141,7 @@ End Class
 <CLSCompliant(False)> _
 <System.Serializable()> _
 <System.Runtime.Serialization.DataContract()> _
-<Diagnostics.DebuggerDisplay("{ToString(),nq}")> _
+<System.Diagnostics.DebuggerDisplay("{ToString(),nq}")> _
 Public Class CoreResponse
     Inherits CoreMessage
 
@@ -162,7 +162,7 @@ End Class
 
 <Serializable()> _
   <CLSCompliant(False)> _
- <Diagnostics.DebuggerDisplay("{ToString(),nq}")> _
+ <System.Diagnostics.DebuggerDisplay("{ToString(),nq}")> _
 <System.Runtime.Serialization.DataContract()> _
 Public Class Location
     Inherits CoreMessage
@@ -240,7 +240,7 @@ Public Class Location
 End Class
 
 <System.Serializable()>
-<Diagnostics.DebuggerDisplay("{ToString(),nq}")>
+<System.Diagnostics.DebuggerDisplay("{ToString(),nq}")>
 <System.CLSCompliant(False)>
 <System.Runtime.Serialization.DataContract()>
 Public Class LocationListResponse

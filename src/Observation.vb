@@ -57,6 +57,20 @@ Partial Public Class Observation
                  ObsType As ObservationType)
     Me.New(Timestamp, EPCData, Nothing, Antenna, ObsType)
   End Sub
+  ''' <summary>
+  ''' Goes through the TagId setter, so EPCData becomes the tag's full hex form.
+  ''' </summary>
+  Public Sub New(Timestamp As DateTime,
+                 TagId As EPCEncoding,
+                 TagTID As String,
+                 Antenna As Integer,
+                 ObsType As ObservationType)
+    ObservationTime = Timestamp
+    Me.TagId = TagId
+    Me.SerializedTID = TagTID
+    Me.Antenna = Antenna
+    Me.ObsType = ObsType
+  End Sub
   <DataMemberAttribute(IsRequired:=True, Order:=0)> _
   Public ObservationTime As DateTime  ' Observation Time
   ''' <summary>
