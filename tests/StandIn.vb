@@ -1,0 +1,34 @@
+Imports System.IO
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' The Core service stand-in, hosted once for all the tests on the endpoints of App.config.
+''' </summary>
+Module StandIn
+
+    Public ReadOnly Service As CoreService = Start()
+
+    Private Function Start() As CoreService
+        Dim Started As New CoreService(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CoreData.txt"))
+        Started.Open()
+        Return Started
+    End Function
+
+    Public Function StationNamed(Name As String) As StationInfo
+        Return Service.Stations.Find(Function(s) s.Name = Name)
+    End Function
+
+    ''' <summary>
+    ''' True once Condition holds, False when it still doesn't after the given seconds.
+    ''' </summary>
+    Public Function WaitFor(Condition As Func(Of Boolean), Optional Seconds As Integer = 20) As Boolean
+        Dim Watch As Stopwatch = Stopwatch.StartNew()
+        Do Until Condition()
+            If Watch.Elapsed.TotalSeconds > Seconds Then Return False
+            System.Threading.Thread.Sleep(50)
+        Loop
+        Return True
+    End Function
+
+End Module
