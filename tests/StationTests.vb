@@ -2,18 +2,16 @@ Imports System.IO
 Imports System.Threading.Tasks
 
 ''' <summary>
-''' A started CoreClientControl against the stand-in. Mono's duplex Close waits 60 s, so a control
-''' is stopped in the background once the service has seen it log off.
+''' Started CoreClientControls against the stand-in, one at a time, since they share the ObsStore
+''' folder. Mono's duplex Close waits 60 s, so a control is stopped in the background once its
+''' thread has ended.
 ''' </summary>
 Public Class StationTests
 
-    Private Const ENDPOINT As String = "NetTcpBinding_ICoreService"
+    Friend Const ENDPOINT As String = "NetTcpBinding_ICoreService"
 
-    Friend Shared Function StartStation(SerialNumber As String, Optional RemoteUri As String = Nothing) As CoreClientControl
-        Dim Station As New CoreClientControl(ENDPOINT, SerialNumber)
-        If RemoteUri IsNot Nothing Then Station.Restart(ENDPOINT, RemoteUri, SerialNumber)
-        Station.Start()
-        Return Station
+    Friend Shared Function NewObservation(EPC As String) As Observation
+        Return New Observation(DateTime.Now, EPC, 1, Observation.ObservationType.Visibility, "tester", "DOCK", 0, Nothing)
     End Function
 
     ''' <summary>
@@ -24,8 +22,14 @@ Public Class StationTests
         Assert.True(WaitFor(Function() StationNamed(Name).LastTransaction = "StationLoggedOff"))
     End Sub
 
+    Private Shared Function Logged(EPC As String) As Integer
+        SyncLock Service.Log
+            Return Service.Log.FindIndex(Function(Line) Line.Contains(EPC))
+        End SyncLock
+    End Function
+
     <Fact>
-    Public Sub Authenticates_WithSerialNumber_AndStaysConnected()
+    Public Sub Authenticates_StaysConnected_AndLogsOffWhenStopped()
         Dim Connected As New List(Of Boolean)
         Dim Station As New CoreClientControl(ENDPOINT, "SN1001")
         AddHandler Station.ConnectionStatusChanged, Sub(sender, IsConnected) Connected.Add(IsConnected)
@@ -37,6 +41,168 @@ Public Class StationTests
         Assert.True(Station.UpTime > TimeSpan.Zero)
         StopStation(Station, "DOCK-01")
         Assert.False(StationNamed("DOCK-01").IsOnLine)
+    End Sub
+
+    <Fact>
+    Public Sub UnknownSerialNumber_GivesInvalidActivationKey_AndNothingIsSent()
+        Dim Replies As New List(Of CoreAuthResponse)
+        Dim Station As New CoreClientControl(ENDPOINT, "SN9999")
+        AddHandler Station.AuthenticationChanged, Sub(sender, AuthRsp) Replies.Add(AuthRsp)
+        Station.Start()
+        Assert.True(WaitFor(Function() Station.LastErrorCode = ErrorCode.InvalidActivationKey))
+        Assert.Contains(Replies, Function(r) r.ErrCode = ErrorCode.InvalidActivationKey)
+        Assert.False(Station.IsConnected)
+        Dim Reply As CoreResponse = Nothing
+        Assert.False(Station.LogDeactivate(NewObservation("3034257BF7194E4000003001"), Reply))
+        Assert.Equal(ErrorCode.NotAuthorized, Reply.ErrCode)
+        Task.Run(AddressOf Station.Stop)
+    End Sub
+
+    <Fact>
+    Public Sub Offline_KeepsObservationsOnDisk_AndSendsThemOldestFirst_AfterRestart()
+        Dim Store As New TagObservationStore(Path.Combine(CoreClientControl.GetCommonAppDataPath(), "ObsStore"))
+        Dim EPCs As String() = {"3034257BF7194E4000002001", "3034257BF7194E4000002002"}
+        Dim Station As New CoreClientControl(ENDPOINT, "SN1001")
+        Station.Restart(ENDPOINT, "net.tcp://localhost:18709/CoreService", "SN1001")
+        Station.Start()
+        For Each EPC As String In EPCs
+            Assert.True(Station.LogObservation(NewObservation(EPC)))
+        Next
+        Assert.True(WaitFor(Function() Not Store.IsEmpty()))
+        System.Threading.Thread.Sleep(1000)
+        Assert.Equal(-1, Logged(EPCs(0)))
+
+        Station.Restart(ENDPOINT, Nothing, "SN1002")
+        Assert.True(WaitFor(Function() Logged(EPCs(1)) >= 0))
+        Assert.StartsWith("DOCK-02", Service.Log(Logged(EPCs(0))))
+        Assert.True(Logged(EPCs(0)) < Logged(EPCs(1)))
+        Assert.True(Store.IsEmpty())
+        StopStation(Station, "DOCK-02")
+    End Sub
+
+End Class
+
+''' <summary>
+''' One connected station for the requests that go through it.
+''' </summary>
+Public Class ConnectedStation
+    Implements IDisposable
+
+    Public ReadOnly Station As New CoreClientControl(StationTests.ENDPOINT, "SN1001")
+
+    Public Sub New()
+        Station.Start()
+        Assert.True(WaitFor(Function() Station.IsConnected))
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        StationTests.StopStation(Station, "DOCK-01")
+    End Sub
+
+End Class
+
+Public Class StationRequestTests
+    Implements IClassFixture(Of ConnectedStation)
+
+    Private ReadOnly Station As CoreClientControl
+
+    Public Sub New(Fixture As ConnectedStation)
+        Station = Fixture.Station
+    End Sub
+
+    Private Shared Function LoggedLine(Text As String) As String
+        SyncLock Service.Log
+            Return Service.Log.Find(Function(Line) Line.Contains(Text))
+        End SyncLock
+    End Function
+
+    <Fact>
+    Public Sub LogObservation_IsQueuedAndSent()
+        Assert.True(Station.LogObservation(StationTests.NewObservation("3034257BF7194E4000001001")))
+        Assert.True(WaitFor(Function() LoggedLine("3034257BF7194E4000001001") IsNot Nothing))
+        Assert.StartsWith("DOCK-01 LogObservation", LoggedLine("3034257BF7194E4000001001"))
+    End Sub
+
+    <Fact>
+    Public Sub LogDeactivate_IsSentAtOnce()
+        Dim Obs As Observation = StationTests.NewObservation("3034257BF7194E4000001002")
+        Obs.ObsType = Observation.ObservationType.Deactivate
+        Dim Reply As CoreResponse = Nothing
+        Assert.True(Station.LogDeactivate(Obs, Reply))
+        Assert.Contains("Deactivate", LoggedLine("3034257BF7194E4000001002"))
+    End Sub
+
+    <Fact>
+    Public Sub SetStationStatus_ReachesTheService()
+        Station.SetStationStatus(True, True)
+        Assert.True(WaitFor(Function() StationNamed("DOCK-01").StnStatus.IsRunning AndAlso StationNamed("DOCK-01").StnStatus.IsEnabled))
+        Assert.True(StationNamed("DOCK-01").IsOnLine)
+    End Sub
+
+    <Fact>
+    Public Sub LogLocation_ReachesTheService()
+        Dim Init As New ObservationLocation(DateTime.Now, "3034257BF7194E4000001003", "DOCK-01", ObservationLocation.ObservationType.Initialize, 2, -60, "tester")
+        Dim Reply As CoreResponse = Nothing
+        Assert.True(Station.LogLocation(Init, Reply))
+        Assert.StartsWith("DOCK-01 LogLocation", LoggedLine("3034257BF7194E4000001003"))
+        Assert.Equal(ErrorCode.Success, Station.LastErrorCode)
+    End Sub
+
+    <Fact>
+    Public Sub GetLocations_ByAisleBay_TID_AndEPC()
+        Dim Reply As LocationListResponse = Nothing
+        Assert.True(Station.GetLocations_ByAisleBay("WH1", "A01", "B02", Reply))
+        Assert.Equal(2, Reply.LocationList.Single().RecordId)
+        Assert.True(Station.GetLocations_ByEPC("3034257BF7194E4000001A85", Reply))
+        Assert.Equal(1, Reply.LocationCnt)
+        Assert.Equal("Active", Reply.LocationList.Single().Status)
+        Assert.True(Station.GetLocations_ByTID("E2003412012345678902", Reply))
+        Assert.Equal("B02", Reply.LocationList.Single().Bay)
+        ' Record 3 is an inactive assignment.
+        Assert.False(Station.GetLocations_ByTID("E2003412012345678903", Reply))
+        Assert.Equal(ErrorCode.NotFound, Reply.ErrCode)
+    End Sub
+
+    <Fact>
+    Public Sub GetAntennaMaster_OfAnAisle()
+        Dim Reply As AntennaMaster = Nothing
+        Assert.True(Station.GetAntennaMaster("A01", Reply))
+        Assert.True(Reply.Reader1Ant1Enabled)
+        Assert.Equal(30.5, Reply.Reader1Ant1Pwr)
+        Assert.False(Station.GetAntennaMaster("A99", Reply))
+        Assert.Equal(ErrorCode.NotFound, Reply.ErrCode)
+    End Sub
+
+    <Fact>
+    Public Sub HighJumpToGalaxyTrack_GetByLP_GetAll_Update()
+        Dim Reply As HighjumpToGalaxyTrackResponse = Nothing
+        Assert.True(Station.t_rfid_hj_to_Galaxy_GetAll(Reply))
+        Assert.Equal(Service.HJToGalaxy.Count, Reply.HJ_To_GlsyTrkCnt)
+        Assert.True(Station.t_rfid_hj_to_Galaxy_GetByLP("LP0002", Reply))
+        Dim Row As HighjumpToGalaxyTrack = Reply.lstHJ_To_GlxyTrk.Single()
+        Row.Processed = "Y"
+        Dim Updated As CoreResponse = Nothing
+        Assert.True(Station.t_rfid_hj_to_Galaxy_Update(Row, Updated))
+        Assert.True(Station.t_rfid_hj_to_Galaxy_GetByLP("LP0002", Reply))
+        Assert.Equal("Y", Reply.lstHJ_To_GlxyTrk.Single().Processed)
+        Assert.False(Station.t_rfid_hj_to_Galaxy_GetByLP("LP9999", Reply))
+    End Sub
+
+    <Fact>
+    Public Sub GalaxyTrackToHighJump_Insert_GetByLP_GetByID_Update()
+        Dim Reply As CoreResponse = Nothing
+        Dim Row As New GalaxyTrackToHighjump With {.Hu_Id = "LP0100", .Wh_Id = "WH1", .Device = "DOCK-01", .Tag_Id = "3034257BF7194E4000001004"}
+        Assert.True(Station.t_rfid_Galaxy_to_HJ_Insert(Row, Reply))
+        Dim Found As GalaxyTrackToHighjumpResponse = Nothing
+        Assert.True(Station.t_rfid_Galaxy_to_HJ_GetByLP("LP0100", Found))
+        Row = Found.lstGlxyTrk_To_HJ.Single()
+        Assert.NotEqual(0, Row.entry_id)
+        Assert.False(Station.t_rfid_Galaxy_to_HJ_Insert(Row, Reply))
+        Assert.Equal(ErrorCode.RecordExists, Station.LastErrorCode)
+        Row.Processed = "Y"
+        Assert.True(Station.t_rfid_Galaxy_to_HJ_Update(Row, Reply))
+        Assert.True(Station.t_rfid_Galaxy_to_HJ_GetByID(Row.entry_id, Found))
+        Assert.Equal("Y", Found.lstGlxyTrk_To_HJ.Single().Processed)
     End Sub
 
 End Class
