@@ -20,6 +20,15 @@ Module StandIn
     End Function
 
     ''' <summary>
+    ''' The index of the service's first log line that holds Text, or -1.
+    ''' </summary>
+    Public Function Logged(Text As String) As Integer
+        SyncLock Service.Log
+            Return Service.Log.FindIndex(Function(Line) Line.Contains(Text))
+        End SyncLock
+    End Function
+
+    ''' <summary>
     ''' True once Condition holds, False when it still doesn't after the given seconds.
     ''' </summary>
     Public Function WaitFor(Condition As Func(Of Boolean), Optional Seconds As Integer = 20) As Boolean

@@ -22,12 +22,6 @@ Public Class StationTests
         Assert.True(WaitFor(Function() StationNamed(Name).LastTransaction = "StationLoggedOff"))
     End Sub
 
-    Private Shared Function Logged(EPC As String) As Integer
-        SyncLock Service.Log
-            Return Service.Log.FindIndex(Function(Line) Line.Contains(EPC))
-        End SyncLock
-    End Function
-
     <Fact>
     Public Sub Authenticates_StaysConnected_AndLogsOffWhenStopped()
         Dim Connected As New List(Of Boolean)
@@ -110,17 +104,11 @@ Public Class StationRequestTests
         Station = Fixture.Station
     End Sub
 
-    Private Shared Function LoggedLine(Text As String) As String
-        SyncLock Service.Log
-            Return Service.Log.Find(Function(Line) Line.Contains(Text))
-        End SyncLock
-    End Function
-
     <Fact>
     Public Sub LogObservation_IsQueuedAndSent()
         Assert.True(Station.LogObservation(StationTests.NewObservation("3034257BF7194E4000001001")))
-        Assert.True(WaitFor(Function() LoggedLine("3034257BF7194E4000001001") IsNot Nothing))
-        Assert.StartsWith("DOCK-01 LogObservation", LoggedLine("3034257BF7194E4000001001"))
+        Assert.True(WaitFor(Function() Logged("3034257BF7194E4000001001") >= 0))
+        Assert.StartsWith("DOCK-01 LogObservation", Service.Log(Logged("3034257BF7194E4000001001")))
     End Sub
 
     <Fact>
@@ -129,7 +117,7 @@ Public Class StationRequestTests
         Obs.ObsType = Observation.ObservationType.Deactivate
         Dim Reply As CoreResponse = Nothing
         Assert.True(Station.LogDeactivate(Obs, Reply))
-        Assert.Contains("Deactivate", LoggedLine("3034257BF7194E4000001002"))
+        Assert.Contains("Deactivate", Service.Log(Logged("3034257BF7194E4000001002")))
     End Sub
 
     <Fact>
@@ -144,7 +132,7 @@ Public Class StationRequestTests
         Dim Init As New ObservationLocation(DateTime.Now, "3034257BF7194E4000001003", "DOCK-01", ObservationLocation.ObservationType.Initialize, 2, -60, "tester")
         Dim Reply As CoreResponse = Nothing
         Assert.True(Station.LogLocation(Init, Reply))
-        Assert.StartsWith("DOCK-01 LogLocation", LoggedLine("3034257BF7194E4000001003"))
+        Assert.StartsWith("DOCK-01 LogLocation", Service.Log(Logged("3034257BF7194E4000001003")))
         Assert.Equal(ErrorCode.Success, Station.LastErrorCode)
     End Sub
 

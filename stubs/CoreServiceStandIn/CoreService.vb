@@ -205,11 +205,18 @@ Public Class CoreService
     End Function
 
     Public Function t_rfid_hj_to_Galaxy_Update(AuthToken As String, HJtoGlxyTrk As HighjumpToGalaxyTrack) As CoreResponse Implements ICoreService.t_rfid_hj_to_Galaxy_Update, ICoreServiceEmbedded.t_rfid_hj_to_Galaxy_Update
+        Return UpdateRow(AuthToken, HJToGalaxy, Function(r) r.entry_id = HJtoGlxyTrk.entry_id, HJtoGlxyTrk)
+    End Function
+
+    ''' <summary>
+    ''' Replaces the row that Match finds in Table; NotFound when there is none.
+    ''' </summary>
+    Private Function UpdateRow(Of T)(AuthToken As String, Table As List(Of T), Match As Predicate(Of T), Row As T) As CoreResponse
         Dim Reply As CoreResponse = Nothing
         If Station(AuthToken, Reply) Is Nothing Then Return Reply
-        Dim Index As Integer = HJToGalaxy.FindIndex(Function(r) r.entry_id = HJtoGlxyTrk.entry_id)
-        If Index < 0 Then Return New CoreResponse(ErrorCode.NotFound, "No entry " & HJtoGlxyTrk.entry_id)
-        HJToGalaxy(Index) = HJtoGlxyTrk
+        Dim Index As Integer = Table.FindIndex(Match)
+        If Index < 0 Then Return New CoreResponse(ErrorCode.NotFound, "No such entry")
+        Table(Index) = Row
         Return Reply
     End Function
 
@@ -244,12 +251,7 @@ Public Class CoreService
     End Function
 
     Public Function t_rfid_Galaxy_to_HJ_Update(AuthToken As String, GlxyTrkToHiJmp As GalaxyTrackToHighjump) As CoreResponse Implements ICoreService.t_rfid_Galaxy_to_HJ_Update, ICoreServiceEmbedded.t_rfid_Galaxy_to_HJ_Update
-        Dim Reply As CoreResponse = Nothing
-        If Station(AuthToken, Reply) Is Nothing Then Return Reply
-        Dim Index As Integer = GalaxyToHJ.FindIndex(Function(r) r.entry_id = GlxyTrkToHiJmp.entry_id)
-        If Index < 0 Then Return New CoreResponse(ErrorCode.NotFound, "No entry " & GlxyTrkToHiJmp.entry_id)
-        GalaxyToHJ(Index) = GlxyTrkToHiJmp
-        Return Reply
+        Return UpdateRow(AuthToken, GalaxyToHJ, Function(r) r.entry_id = GlxyTrkToHiJmp.entry_id, GlxyTrkToHiJmp)
     End Function
 
     Public Sub SubscribeStation() Implements ICoreService.Subscribe
