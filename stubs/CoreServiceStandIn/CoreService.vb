@@ -107,10 +107,6 @@ Public Class CoreService
         Return LocationReply(Locations.FindAll(Function(l) Match(l) AndAlso (l.Status = "Active" OrElse l.Status = "Unknown")))
     End Function
 
-    Private Function AntennaReply(Aisle As String) As AntennaMaster
-        Return If(Antennas.Find(Function(a) a.Aisle = Aisle), New AntennaMaster(ErrorCode.NotFound, "No antenna configuration for aisle " & Aisle))
-    End Function
-
 #End Region
 
 #Region " ICoreService, ICoreServiceEmbedded "
@@ -186,7 +182,7 @@ Public Class CoreService
     Public Function GetAntennaMaster(AuthToken As String, Aisle As String) As AntennaMaster Implements ICoreService.GetAntennaMaster, ICoreServiceEmbedded.GetAntennaMaster, ICoreService.AisleAntennaConfig_GetByAisle
         Dim Reply As AntennaMaster = Nothing
         If Station(AuthToken, Reply) Is Nothing Then Return Reply
-        Return AntennaReply(Aisle)
+        Return If(Antennas.Find(Function(a) a.Aisle = Aisle), New AntennaMaster(ErrorCode.NotFound, "No antenna configuration for aisle " & Aisle))
     End Function
 
     Public Function t_rfid_hj_to_Galaxy_GetByLP(AuthToken As String, LicensePlate As String) As HighjumpToGalaxyTrackResponse Implements ICoreService.t_rfid_hj_to_Galaxy_GetByLP, ICoreServiceEmbedded.t_rfid_hj_to_Galaxy_GetByLP
