@@ -15,7 +15,7 @@ Public Class RunningUI
         AddHandler UI.ConnectionStatusChanged, Sub(sender, IsConnected) Connected.Add(IsConnected)
         AddHandler CoreUICallbackHandler.ServiceStateStateChanged, AddressOf ServiceStates.Add
         UI.Start()
-        Assert.True(WaitFor(Function() UI.IsConnected AndAlso ServiceStates.Count = 3))
+        Assert.True(WaitFor(Function() Connected.Contains(True) AndAlso ServiceStates.Count = 3))
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
