@@ -178,6 +178,7 @@ Public Class CoreAuthResponse
         MyBase.New()
 
         Me.AuthToken = AuthToken
+        Me.StationType = StationType
     End Sub
 
     ''' <summary>

@@ -55,6 +55,8 @@ Public Class CoreClientControl
 
     Private mCoreAuthRspnse As CoreAuthResponse
 
+    Private ReadOnly mobjAuthLock As New Object
+
     Private mstrAuthTkn As String
 
 
@@ -178,8 +180,9 @@ Public Class CoreClientControl
         Get
             ' Both conditions are required: the channel must be Opened and the last authentication
             ' response must be error-free.
-            Return ((mCoreClntCtrl IsNot Nothing) AndAlso
-                    (mCoreClntCtrl.State = CommunicationState.Opened) AndAlso
+            Dim objCoreClnt As CoreClient = mCoreClntCtrl
+            Return ((objCoreClnt IsNot Nothing) AndAlso
+                    (objCoreClnt.State = CommunicationState.Opened) AndAlso
                     IsConnected_ConnectionKey())
         End Get
     End Property
@@ -710,13 +713,14 @@ Public Class CoreClientControl
                                 Dim CoreReply As CoreResponse = Nothing
 
                                 ' intCount was reset to 0 at the top of this pass, so up to 26
-                                ' stored observations are tried. Failed ones stay in the store for
-                                ' a later pass.
+                                ' stored observations are tried. Ones that could not be delivered
+                                ' (a transmission error or NotAuthorized) stay in the store for a
+                                ' later pass; one that the service refused is removed.
                                 While ((Not mTagObservationStore.IsEmpty()) AndAlso (intCount <= 25))
                                     intCount += 1
                                     If (mTagObservationStore.GetNextObservation(intQueueAddress, objPersObs)) Then
                                         LogObservation_local(objPersObs, CoreReply)
-                                        If ((CoreReply IsNot Nothing) AndAlso (Not CoreReply.IsError)) Then
+                                        If ((CoreReply IsNot Nothing) AndAlso (Not CoreReply.IsTxError) AndAlso (CoreReply.ErrCode <> ErrorCode.NotAuthorized)) Then
                                             mTagObservationStore.RemoveObservation(intQueueAddress)
                                         End If
                                     End If
@@ -732,12 +736,12 @@ Public Class CoreClientControl
                                 While (Not mBlockingQueue_Observations.IsEmpty) AndAlso (intCount <= 25)
                                     intCount += 1
                                     Dim CoreReply As CoreResponse = Nothing
-                                    ' The head is only peeked. It is dequeued after a successful
-                                    ' send, so a failed reading stays at the head and is tried
-                                    ' again within the same cap.
+                                    ' The head is only peeked. It is dequeued once the service has
+                                    ' taken or refused it, so a reading that could not be delivered
+                                    ' stays at the head and is tried again within the same cap.
                                     LogObservation_local(mBlockingQueue_Observations.Peek, CoreReply)
 
-                                    If ((CoreReply IsNot Nothing) AndAlso (Not CoreReply.IsError)) Then
+                                    If ((CoreReply IsNot Nothing) AndAlso (Not CoreReply.IsTxError) AndAlso (CoreReply.ErrCode <> ErrorCode.NotAuthorized)) Then
                                         ' Thread Safety: If any other thread here. They'll RemoveAt it next tiem (IGNORE)
                                         mBlockingQueue_Observations.Dequeue()
                                     End If
@@ -842,8 +846,8 @@ Public Class CoreClientControl
     End Function
 
     ''' <summary>
-    ''' This always leaves the proxy as Nothing and clears the token. Only the key-change branch of
-    ''' ThreadMain creates a new proxy.
+    ''' This always leaves the proxy as Nothing, clears the token and flags a key change, so the
+    ''' key-change branch of ThreadMain, the only place that creates a proxy, builds a new one.
     ''' </summary>
     Private Sub DisconnectProxy_CKOK()
         Try
@@ -864,6 +868,7 @@ Public Class CoreClientControl
             mCoreClntCtrl.Abort()
         Finally
             mCoreClntCtrl = Nothing
+            mManualEvent_ConnectionKeyChanged.Set()
         End Try
         mstrAuthTkn = Nothing
     End Sub
@@ -873,13 +878,12 @@ Public Class CoreClientControl
         Dim blnResult As Boolean = False
         Try
 
-            ' The previous code is captured before the call so AuthenticationChanged is raised
-            ' only when the result code differs from the last one.
-            Dim enumConnectionStatus As ErrorCode = mCoreAuthRspnse.ErrCode
-            SyncLock mCoreAuthRspnse
-                ' The lock is taken on the previous response object and the field is then
-                ' replaced, so threads that lock after this point lock the new object, not the one
-                ' held here.
+            ' The lock is on an object that is never replaced, so one thread at a time
+            ' authenticates and stores the token and the response.
+            SyncLock mobjAuthLock
+                ' The previous code is captured before the call so AuthenticationChanged is raised
+                ' only when the result code differs from the last one.
+                Dim enumConnectionStatus As ErrorCode = mCoreAuthRspnse.ErrCode
                 mCoreAuthRspnse = mCoreClntCtrl.AuthenticateStation(mstrKeySrlNum)
                 blnResult = (Not mCoreAuthRspnse.IsError)
                 ' The token is taken from every response, including failed ones, so a failed

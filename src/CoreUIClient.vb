@@ -191,7 +191,8 @@ Public Class CoreUIClientControl
     ''' </summary>
     Public ReadOnly Property IsConnected As Boolean
         Get
-            Return (Me._Client IsNot Nothing) AndAlso (Me._Client.State = System.ServiceModel.CommunicationState.Opened)
+            Dim Client As CoreUIClient = Me._Client
+            Return (Client IsNot Nothing) AndAlso (Client.State = System.ServiceModel.CommunicationState.Opened)
         End Get
     End Property
 

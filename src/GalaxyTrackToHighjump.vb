@@ -139,6 +139,7 @@ End Class
 ''' Container to wrap a list of Galaxy Track to Highjump Messages
 ''' </summary>
 ''' <remarks></remarks>
+<DataContract()> _
 Public Class GalaxyTrackToHighjumpResponse
     Inherits CoreMessage
 

@@ -73,4 +73,19 @@ Public Class DataTests
         Assert.Equal(Reply.People(0).ToString(), Reply.People(0).Clone().ToString())
     End Sub
 
+    <Fact>
+    Public Sub AuthResponse_KeepsTheStationType_ThroughTheSerializer()
+        Dim Auth As CoreAuthResponse = RoundTrip(New CoreAuthResponse("T1", 4, "Dock", 0, 0, 0))
+        Assert.Equal("AuthToken: T1, StationType: Dock", Auth.ToString())
+    End Sub
+
+    Private Shared Function RoundTrip(Of T)(Value As T) As T
+        Dim Serializer As New System.Runtime.Serialization.DataContractSerializer(GetType(T))
+        Using Stream As New System.IO.MemoryStream()
+            Serializer.WriteObject(Stream, Value)
+            Stream.Position = 0
+            Return DirectCast(Serializer.ReadObject(Stream), T)
+        End Using
+    End Function
+
 End Class

@@ -41,3 +41,16 @@ Module StandIn
     End Function
 
 End Module
+
+''' <summary>
+''' A second stand-in, on the endpoint that App.config gives this type, for a service that goes away
+''' and comes back.
+''' </summary>
+Public Class RestartedService
+    Inherits CoreService
+
+    Public Sub New()
+        MyBase.New(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "CoreData.txt"))
+    End Sub
+
+End Class

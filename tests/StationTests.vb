@@ -53,12 +53,13 @@ Public Class StationTests
     End Sub
 
     <Fact>
-    Public Sub Offline_KeepsObservationsOnDisk_AndSendsThemOldestFirst_AfterRestart()
+    Public Sub Offline_KeepsObservationsOnDisk_AndSendsThemOldestFirst_AfterRestart_PastARefusedOne()
         Dim Store As New TagObservationStore(Path.Combine(CoreClientControl.GetCommonAppDataPath(), "ObsStore"))
         Dim EPCs As String() = {"3034257BF7194E4000002001", "3034257BF7194E4000002002"}
         Dim Station As New CoreClientControl(ENDPOINT, "SN1001")
         Station.Restart(ENDPOINT, "net.tcp://localhost:18709/CoreService", "SN1001")
         Station.Start()
+        Assert.True(Station.LogObservation(NewObservation("not a tag")))
         For Each EPC As String In EPCs
             Assert.True(Station.LogObservation(NewObservation(EPC)))
         Next
@@ -72,6 +73,30 @@ Public Class StationTests
         Assert.True(Logged(EPCs(0)) < Logged(EPCs(1)))
         Assert.True(Store.IsEmpty())
         StopStation(Station, "DOCK-02")
+    End Sub
+
+    <Fact>
+    Public Sub ARequestFails_WhenTheServiceGoesAway_AndTheStationReconnects_WhenItIsBack()
+        Dim Connected As New List(Of Boolean)
+        Dim Restarted As New RestartedService()
+        Restarted.Open()
+        Dim Station As New CoreClientControl(ENDPOINT, "SN1001")
+        AddHandler Station.ConnectionStatusChanged, Sub(sender, IsConnected) Connected.Add(IsConnected)
+        Station.Restart(ENDPOINT, "net.tcp://localhost:18711/CoreService", "SN1001")
+        Station.Start()
+        Assert.True(WaitFor(Function() Restarted.Stations(0).LastTransaction = "SetStationStatus"))
+        Restarted.Host.Abort()
+        Dim Reply As LocationListResponse = Nothing
+        Assert.False(Station.GetLocations_ByEPC("3034257BF7194E4000001A85", Reply))
+        Assert.Equal(ErrorCode.ServerFault, Reply.ErrCode)
+
+        Connected.Clear()
+        Restarted.Open()
+        Assert.True(WaitFor(Function() Connected.Contains(True), 40))
+        Assert.True(Station.GetLocations_ByEPC("3034257BF7194E4000001A85", Reply))
+        Task.Run(AddressOf Station.Stop)
+        Assert.True(WaitFor(Function() Restarted.Stations(0).LastTransaction = "StationLoggedOff"))
+        Restarted.Host.Abort()
     End Sub
 
 End Class
@@ -105,7 +130,8 @@ Public Class StationRequestTests
     End Sub
 
     <Fact>
-    Public Sub LogObservation_IsQueuedAndSent()
+    Public Sub LogObservation_IsQueuedAndSent_AndARefusedOneHoldsUpNoOther()
+        Assert.True(Station.LogObservation(StationTests.NewObservation("not a tag")))
         Assert.True(Station.LogObservation(StationTests.NewObservation("3034257BF7194E4000001001")))
         Assert.True(WaitFor(Function() Logged("3034257BF7194E4000001001") >= 0))
         Assert.StartsWith("DOCK-01 LogObservation", Service.Log(Logged("3034257BF7194E4000001001")))

@@ -147,10 +147,15 @@ Public Class CoreService
         NotifyStationChanged(StationEventType.ConnectionStatusChanged, Info)
     End Sub
 
+    ''' <summary>
+    ''' An observation whose EPC data isn't a tag is refused.
+    ''' </summary>
     Public Function LogObservation(AuthToken As String, Obs As Observation) As CoreResponse Implements ICoreService.LogObservation, ICoreServiceEmbedded.LogObservation
         Dim Reply As CoreResponse = Nothing
         Dim Info As StationInfo = Station(AuthToken, Reply)
-        If Info IsNot Nothing Then AddToLog(Info, "LogObservation", Obs)
+        If Info Is Nothing Then Return Reply
+        If Obs.TagId Is Nothing Then Return New CoreResponse(ErrorCode.ItemDoesNotExist, "No tag in the observation")
+        AddToLog(Info, "LogObservation", Obs)
         Return Reply
     End Function
 
