@@ -720,7 +720,7 @@ Public Class CoreClientControl
                                     intCount += 1
                                     If (mTagObservationStore.GetNextObservation(intQueueAddress, objPersObs)) Then
                                         LogObservation_local(objPersObs, CoreReply)
-                                        If ((CoreReply IsNot Nothing) AndAlso (Not CoreReply.IsTxError) AndAlso (CoreReply.ErrCode <> ErrorCode.NotAuthorized)) Then
+                                        If (IsAnswered(CoreReply)) Then
                                             mTagObservationStore.RemoveObservation(intQueueAddress)
                                         End If
                                     End If
@@ -741,7 +741,7 @@ Public Class CoreClientControl
                                     ' stays at the head and is tried again within the same cap.
                                     LogObservation_local(mBlockingQueue_Observations.Peek, CoreReply)
 
-                                    If ((CoreReply IsNot Nothing) AndAlso (Not CoreReply.IsTxError) AndAlso (CoreReply.ErrCode <> ErrorCode.NotAuthorized)) Then
+                                    If (IsAnswered(CoreReply)) Then
                                         ' Thread Safety: If any other thread here. They'll RemoveAt it next tiem (IGNORE)
                                         mBlockingQueue_Observations.Dequeue()
                                     End If
@@ -810,6 +810,14 @@ Public Class CoreClientControl
         End If
         SetLastErrorVariables(reply)
         Return (Not reply.IsError)
+    End Function
+
+    ''' <summary>
+    ''' True when the service has taken or refused the observation; False when it could not be
+    ''' delivered (a transmission error or NotAuthorized).
+    ''' </summary>
+    Private Shared Function IsAnswered(Reply As CoreResponse) As Boolean
+        Return ((Reply IsNot Nothing) AndAlso (Not Reply.IsTxError) AndAlso (Reply.ErrCode <> ErrorCode.NotAuthorized))
     End Function
 
     ''' <summary>
