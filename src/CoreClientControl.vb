@@ -41,7 +41,7 @@ Public Class CoreClientControl
 
 #Region "Attributes"
 
-    Private mostrExcepRetryDurMs As Integer
+    Private mintExcepRetryDurMs As Integer
 
     Private mustrEndPointName As String
 
@@ -66,9 +66,9 @@ Public Class CoreClientControl
 
     Private mstrLastErrorMessage As String
 
-    Private manlStartDtTDttm As DateTime
+    Private mdtmStartTime As DateTime
 
-    Private manlLastKeepAliveDttm As DateTime
+    Private mdtmLastKeepAlive As DateTime
 
     Private mStationStatus As StationStatus
 
@@ -192,7 +192,7 @@ Public Class CoreClientControl
         Get
             ' This is measured from the start of ThreadMain. Before that, the start time is
             ' DateTime.MinValue.
-            Return (DateTime.Now - manlStartDtTDttm)
+            Return (DateTime.Now - mdtmStartTime)
         End Get
     End Property
 
@@ -563,8 +563,8 @@ Public Class CoreClientControl
         If (MyBase.ShutdownEvent.WaitOne(0, False)) Then
             Return
         Else
-            manlStartDtTDttm = DateTime.Now
-            manlLastKeepAliveDttm = DateTime.Now.Subtract(New TimeSpan(0, 0, 10))
+            mdtmStartTime = DateTime.Now
+            mdtmLastKeepAlive = DateTime.Now.Subtract(New TimeSpan(0, 0, 10))
 
             mTagObservationStore.CleanUp()
 
@@ -577,12 +577,12 @@ Public Class CoreClientControl
                                                         mManualWaitEvent_DataAvailable,
                                                         mManualEvent_ConnectionKeyChanged,
                                                         MyBase.ShutdownEvent}
-            Dim blnContinueLooping As Boolean = False
+            Dim blnStopLooping As Boolean = False
             Dim blnAuthOkayLastLoop As Boolean = False
             Dim intRetryDurationMs As Integer = CONN_BAD_AUTH_RETRY_DURATION_MS
             Dim objStopWatch As New Stopwatch
             ' 1 ms makes the first authentication attempt happen almost at once.
-            mostrExcepRetryDurMs = 1
+            mintExcepRetryDurMs = 1
             objStopWatch.Start()
 
             Do
@@ -593,7 +593,7 @@ Public Class CoreClientControl
                     ' On shutdown, everything still in the memory queue is written to disk before
                     ' the loop ends, so buffered readings survive the restart.
                     If (MyBase.ShutdownEvent.WaitOne(10, False)) Then
-                        blnContinueLooping = True
+                        blnStopLooping = True
 
                         If (Not mBlockingQueue_Observations.IsEmpty) Then
                             Dequeue_BlockingQueue_and_Persist_To_ObsStr(mBlockingQueue_Observations.Count)
@@ -633,7 +633,7 @@ Public Class CoreClientControl
 
                             ' Reset stops the stopwatch at zero. Every failing branch below
                             ' restarts it, so the next attempt waits a full interval.
-                            If (objStopWatch.ElapsedMilliseconds > mostrExcepRetryDurMs) Then
+                            If (objStopWatch.ElapsedMilliseconds > mintExcepRetryDurMs) Then
                                 objStopWatch.Reset()
 
                                 SyncLock mCoreClntCtrl
@@ -656,16 +656,16 @@ Public Class CoreClientControl
                                         ' value chosen here.
                                         Select Case (mCoreAuthRspnse.ErrCode)
                                             Case ErrorCode.NotAuthorized
-                                                mostrExcepRetryDurMs = CONN_BAD_AUTH_KEY_RETRY_DURATION_MS
+                                                mintExcepRetryDurMs = CONN_BAD_AUTH_KEY_RETRY_DURATION_MS
 
                                             Case ErrorCode.InvalidActivationKey
-                                                mostrExcepRetryDurMs = CONN_BAD_AUTH_FINAL_RETRY_DURATION_MS
+                                                mintExcepRetryDurMs = CONN_BAD_AUTH_FINAL_RETRY_DURATION_MS
 
                                             Case ErrorCode.DatabaseError
-                                                mostrExcepRetryDurMs = CONN_BAD_AUTH_RETRY_DURATION_MS
+                                                mintExcepRetryDurMs = CONN_BAD_AUTH_RETRY_DURATION_MS
 
                                             Case ErrorCode.ServerFault
-                                                mostrExcepRetryDurMs = CONN_BAD_AUTH_RETRY_DURATION_MS
+                                                mintExcepRetryDurMs = CONN_BAD_AUTH_RETRY_DURATION_MS
 
                                             Case ErrorCode.InvalidStationNumber
 
@@ -767,7 +767,7 @@ Public Class CoreClientControl
                     ' Any exception ends only the current pass. Only a shutdown ends the loop.
                     AppLogger.LogMsg(LogLevel.SEVERE, "GalaxyTrack - COMM - ThreadMain() - ""Exception: {0}""", ex)
                 End Try
-            Loop Until (blnContinueLooping)
+            Loop Until (blnStopLooping)
 
             ' The proxy is closed once after the loop. It logs off first if the station is still
             ' connected.
@@ -891,13 +891,13 @@ Public Class CoreClientControl
             SyncLock mobjAuthLock
                 ' The previous code is captured before the call so AuthenticationChanged is raised
                 ' only when the result code differs from the last one.
-                Dim enumConnectionStatus As ErrorCode = mCoreAuthRspnse.ErrCode
+                Dim enumPreviousErrCode As ErrorCode = mCoreAuthRspnse.ErrCode
                 mCoreAuthRspnse = mCoreClntCtrl.AuthenticateStation(mstrKeySrlNum)
                 blnResult = (Not mCoreAuthRspnse.IsError)
                 ' The token is taken from every response, including failed ones, so a failed
                 ' attempt replaces a token that still worked.
                 mstrAuthTkn = mCoreAuthRspnse.AuthToken
-                If (enumConnectionStatus <> mCoreAuthRspnse.ErrCode) Then RaiseEvent AuthenticationChanged(Me, mCoreAuthRspnse)
+                If (enumPreviousErrCode <> mCoreAuthRspnse.ErrCode) Then RaiseEvent AuthenticationChanged(Me, mCoreAuthRspnse)
 
                 SetLastErrorVariables(mCoreAuthRspnse)
                 AppLogger.LogMsg(LogLevel.FINE, "GalaxyTrack - COMM - AuthenticateStation() - ""Authorized ({0}), Message: {1}""", mCoreAuthRspnse.IsError.ToString, mCoreAuthRspnse.ErrMsg)
