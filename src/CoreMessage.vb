@@ -97,8 +97,8 @@ Public MustInherit Class CoreMessage
     ''' </summary>
     Public ReadOnly Property IsError() As Boolean
         Get
-            ' Any nonzero code counts as an error, including the transmission codes below.
-            Return CInt(Me.ErrCode) <> 0
+            ' Any code but Success counts as an error, including the transmission codes below.
+            Return Me.ErrCode <> ErrorCode.Success
         End Get
     End Property
 
@@ -107,9 +107,9 @@ Public MustInherit Class CoreMessage
     ''' </summary>
     Public ReadOnly Property IsTxError As Boolean
         Get
-            ' Codes with a numeric value of 13 or more are the transmission errors; new enum
+            ' ServerFault and the codes numbered after it are the transmission errors; new enum
             ' members must keep that split.
-            Return CInt(Me.ErrCode) >= 13
+            Return Me.ErrCode >= ErrorCode.ServerFault
         End Get
     End Property
 
