@@ -192,7 +192,6 @@ Public Class GalaxyTrackToHighjumpResponse
         ' Items are copied into a new list, so the caller's list is not shared. AddRange throws if
         ' value is Nothing.
         Me.lstGlxyTrk_To_HJ = New List(Of GalaxyTrackToHighjump)
-        Me.lstGlxyTrk_To_HJ = New List(Of GalaxyTrackToHighjump)
 
         If Not (Me.lstGlxyTrk_To_HJ Is Nothing) Then
 

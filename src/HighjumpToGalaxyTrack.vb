@@ -12,8 +12,8 @@ Imports RenleTro.RFID
    <System.Diagnostics.DebuggerDisplay("{ToString(),nq}")> _
    <System.Runtime.Serialization.DataContract()> _
 <CLSCompliant(False)> _
-Public Class HighjumpToGalaxyTrack  ''''''CLASS**********************************
-    Inherits CoreMessage ''' PARENT CLASS***********************************
+Public Class HighjumpToGalaxyTrack
+    Inherits CoreMessage
 
     <System.Runtime.Serialization.DataMember(Order:=0)> _
     Public entry_id As Integer
@@ -62,7 +62,7 @@ Public Class HighjumpToGalaxyTrack  ''''''CLASS*********************************
   Public Tag_Id As String
 
 
-    Public Sub New() ''' HighjumpToGalaxyTrack
+    Public Sub New()
         MyBase.New()
     End Sub
 
@@ -74,7 +74,6 @@ Public Class HighjumpToGalaxyTrack  ''''''CLASS*********************************
         Me.ErrMsg = ErrMsg
     End Sub
 End Class
-    ''' End HighjumpToGalaxyTrack ********** 
 
 <Serializable()> _
 <System.Runtime.Serialization.DataContract()> _
@@ -94,7 +93,7 @@ Public Class HighjumpToGalaxyTrackResponse
     <System.Runtime.Serialization.DataMember(Order:=1)>
     Public HJ_To_GlsyTrkCnt As Integer
 
-    Public Sub New() ''' HighjumpToGalaxyTrackResponse
+    Public Sub New()
         MyBase.New()
         lstHJ_To_GlxyTrk = New List(Of HighjumpToGalaxyTrack)
     End Sub
@@ -112,7 +111,6 @@ Public Class HighjumpToGalaxyTrackResponse
     ''' </summary>
     Public Sub New(ByVal value As List(Of HighjumpToGalaxyTrack))
         MyBase.New()
-        lstHJ_To_GlxyTrk = New List(Of HighjumpToGalaxyTrack)
         lstHJ_To_GlxyTrk = New List(Of HighjumpToGalaxyTrack)
 
         If (lstHJ_To_GlxyTrk IsNot Nothing) Then
@@ -136,7 +134,6 @@ Public Class HighjumpToGalaxyTrackResponse
     End Function
 
 End Class
-        ''''End HighjumpToGalaxyTrackResponse CLASS******************
 
 <CLSCompliant(False)> _
 <System.Serializable()> _
@@ -158,7 +155,6 @@ Public Class CoreResponse
     End Function
 
 End Class
-'''Addng class for Location
 
 <Serializable()> _
   <CLSCompliant(False)> _
@@ -512,4 +508,4 @@ Public Class ObservationLocation
                            Me.ObsType.ToString, Me.ErrorCode.ToString, Code1, mEPCData)
     End Function
 
-End Class ''' End ObservationLocation
+End Class

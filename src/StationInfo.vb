@@ -65,7 +65,7 @@ Public Class StationInfo
     End Get
   End Property
   Public Overrides Function ToString() As String
-    Dim str As String = String.Format("{0}, {1}, {2}, {3}, {4}, {5}, {6}", _
+    Return String.Format("{0}, {1}, {2}, {3}, {4}, {5}, {6}", _
                                       Name, _
                                       IPAddress, _
                                       IsOnLine.ToString, _
@@ -73,6 +73,5 @@ Public Class StationInfo
                                       LastTransaction, _
                                       LoggedOn.ToString, _
                                       LoggedOff.ToString)
-    Return str
   End Function
 End Class
